@@ -23,7 +23,7 @@ Partial Public Class frmCapture
     ''' Every local file (ldb\ records, images, templates, FingerImage.bmp) is placed relative to
     ''' the application's directory, and this path ends with a backslash.
     ''' </summary>
-    Dim m_sPath As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase) & "\"
+    Dim m_sPath As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.Location) & "\"
 
     Dim m_sCommURL As String
     Dim m_sSQLServer As String
@@ -726,6 +726,7 @@ ErrorHandler:
         btnPrev.Top = CType(btnLocal.Top + (btnLocal.Height - btnPrev.Height) / 2, Integer)
         btnNext.Left = btnSave.Left + btnSave.Width - btnNext.Width
         btnNext.Top = CType(btnSave.Top + (btnSave.Height - btnNext.Height) / 2, Integer)
+        lblNumHits.Top = CType(btnLocal.Top + (btnLocal.Height - lblNumHits.Height) / 2, Integer)
 
         ' With the designer sizes, btnPrev ends at 8 + 20 = 28 and btnNext starts at 112 + 56 - 20
         ' = 148. The label therefore starts at 36 with width 148 - 36 - 8 = 104.

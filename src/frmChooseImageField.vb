@@ -2,7 +2,7 @@
 '      parameter for the selected image field.
 Public Class frmChooseImageField
     Private m_cImageFields As Collection
-    Private m_oSelectedField As RENSAFENClass.clsField
+    Private m_oSelectedField As MUGPDAClass.clsField
     Private m_bOK As Boolean
     Private m_bInputPanelEnabled As Boolean
     Private m_sLastError As String
@@ -11,9 +11,9 @@ Public Class frmChooseImageField
     ''' Blocks until the dialog closes. It returns True only after OK with a selection; on Cancel,
     ''' oSelectedField comes back as Nothing.
     ''' </summary>
-    Public Function Display(ByVal cImageFields As Collection, ByRef oSelectedField As RENSAFENClass.clsField) As Boolean
+    Public Function Display(ByVal cImageFields As Collection, ByRef oSelectedField As MUGPDAClass.clsField) As Boolean
         ' Description: This function accepts a collection of 
-        '   RENSAFENClass.clsFields and displays them in a list,
+        '   MUGPDAClass.clsFields and displays them in a list,
         '   returning the one the user selects.
         ' Accepts:
         '       cImageFields - Required
@@ -87,7 +87,7 @@ ErrorHandler:
         Dim lFormWidth As Long
         Dim lFormHeight As Long
 
-        Dim oFormDisplay As New RENSAFENDisplayForm.clsRENSAFENDisplayForm
+        Dim oFormDisplay As New MUGPDADisplayForm.clsMUGPDADisplayForm
 
         Call oFormDisplay.GetWorkingDimensions(Me, lFormTop, lFormLeft, lFormHeight, lFormWidth, Me.InputPanel1)
 
@@ -110,7 +110,7 @@ ErrorHandler:
 
         Dim lIndex As Long
 
-        Dim oField As RENSAFENClass.clsField
+        Dim oField As MUGPDAClass.clsField
 
         On Error GoTo ErrorHandler
 

@@ -56,7 +56,7 @@ ErrorHandler:
         Dim lFormWidth As Long
         Dim lFormHeight As Long
 
-        Dim oFormDisplay As New RENSAFENDisplayForm.clsRENSAFENDisplayForm
+        Dim oFormDisplay As New MUGPDADisplayForm.clsMUGPDADisplayForm
         Call oFormDisplay.GetWorkingDimensions(Me, lFormTop, lFormLeft, lFormHeight, lFormWidth, Me.InputPanel1)
 
         ' Layout works upward from the bottom: the button sits 8 pixels above the working area's
