@@ -1640,10 +1640,10 @@ ErrorHandler:
             btnSave.Visible = True
         End If
 
-        ' On a new record Cancel needs the DataCancelInsert right; on an existing one it follows
-        ' the DataUpdate right. Every other mode always allows Cancel.
+        ' On a new record Cancel needs the DataCancelInsert right; on an existing one the
+        ' DataCancelUpdate right. Every other mode always allows Cancel.
         btnCancel.Enabled = (m_bInsert And m_bDataCancelInsertRights) Or _
-                            (Not m_bInsert And m_bDataUpdateRights) Or _
+                            (Not m_bInsert And m_bDataCancelUpdateRights) Or _
                             m_bLocal Or _
                             m_bFingerLookup Or _
                             m_bFingerLookupEx Or _
