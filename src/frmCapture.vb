@@ -2651,6 +2651,9 @@ ErrorHandler:
                 End If
             End If
 
+            ' The file holds one line per field, so line breaks in a value are written as spaces.
+            sValue = System.Text.RegularExpressions.Regex.Replace(sValue, "\r\n|\r|\n", " ")
+
             ' PadWithSpaces only lengthens. A prompt, tag, type code or MaxLen longer than 128
             ' characters is written whole and shifts every later column of that line, so the
             ' reader's fixed positions no longer line up.
@@ -2735,7 +2738,7 @@ ErrorHandler:
                         iRet = .RetrieveBlob(m_sSite, _
                                              m_sUserName, _
                                              oObject.O_ID, _
-                                             oObject.IsFullBlobRetrieved, oObject.FullBlob)
+                                             oObject.IsBlobRetrieved, oObject.Blob)
                     End With
                     If iRet <> 0 Then
                         m_sLastError = m_oMUGPDACommXML.LastError()

@@ -30,7 +30,7 @@ Module Driver
     Sub Drive(ByVal oBrinoFen As clsBrinoFen, ByVal ParamArray oSteps() As Func(Of Boolean))
         Dim iStep As Integer = 0
         Dim oFailure As Exception = Nothing
-        Dim dtDeadline As DateTime = DateTime.Now.AddSeconds(60)
+        Dim dtDeadline As DateTime = DateTime.Now.AddSeconds(30)
         Dim oTimer As New Timer With {.Interval = 100}
         AddHandler oTimer.Tick, _
             Sub()
@@ -40,7 +40,8 @@ Module Driver
                             oForm.Close()
                         Next
                     ElseIf DateTime.Now > dtDeadline Then
-                        Throw New TimeoutException("Step " & (iStep + 1) & " of " & oSteps.Length & " never came about.")
+                        Throw New TimeoutException("Step " & (iStep + 1) & " of " & oSteps.Length & " never came about; open: " & _
+                            String.Join(", ", OpenForms().Select(Function(f) f.Text & If(f.GetType().Name = "MessageBoxForm", " (" & MessageText(f) & ")", ""))))
                     ElseIf iStep < oSteps.Length AndAlso oSteps(iStep)() Then
                         iStep += 1
                     End If
@@ -153,6 +154,11 @@ Module Driver
 
     Function PageTitles(ByVal oCapture As Form) As String()
         Return Tabs(oCapture).TabPages.Cast(Of TabPage)().Select(Function(p) p.Text).ToArray()
+    End Function
+
+    ''' <summary>The picture shown on a page of the capture screen.</summary>
+    Function Picture(ByVal oCapture As Form, ByVal sPage As String) As Image
+        Return Tabs(oCapture).TabPages.Cast(Of TabPage)().Single(Function(p) p.Text = sPage).Controls.OfType(Of PictureBox)().Single().Image
     End Function
 
     ''' <summary>The input of a field: the only control of a page titled by its prompt, or the one after its prompt.</summary>

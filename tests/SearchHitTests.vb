@@ -21,7 +21,7 @@ Public Class SearchHitTests
                         Assert.IsType(Of TextBox)(Input(f, "Sex"))
                         Assert.Equal("Female", Input(f, "Sex").Text)
                         Assert.Equal("Seen at the north gate." & vbCrLf & "Carried a red bag.", Input(f, "Notes").Text)
-                        Assert.NotNull(Tabs(f).TabPages(2).Controls.OfType(Of PictureBox)().Single().Image)
+                        Assert.NotNull(Picture(f, "Image"))
                         Assert.Equal("Hit 1 of 2", HitLabel(f).Text)
                         Assert.True(HitLabel(f).Bottom <= f.ClientSize.Height)
                         Assert.False(Find(Of Button)(f, "Save").Visible)

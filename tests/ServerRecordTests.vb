@@ -24,7 +24,7 @@ Public Class ServerRecordTests
                         Assert.Equal({"", "Female", "Male"}, CType(Input(f, "Sex"), ComboBox).Items.Cast(Of Object)().Select(Function(o) o.ToString()))
                         Assert.Equal("Seen at the north gate." & vbCrLf & "Carried a red bag.", Input(f, "Notes").Text)
                         Assert.Throws(Of KeyNotFoundException)(Function() Input(f, "Case Number"))
-                        Assert.NotNull(Tabs(f).TabPages(2).Controls.OfType(Of PictureBox)().Single().Image)
+                        Assert.NotNull(Picture(f, "Image"))
                         Assert.True(Find(Of Button)(f, "Save").Enabled And Find(Of Button)(f, "Cancel").Enabled And Find(Of Button)(f, "Save Local").Visible)
                         Assert.True(MenuItem(f, "Images", "Add").Enabled And MenuItem(f, "Images", "View").Enabled)
                         Assert.True(MenuItem(f, "Finger", "Enroll").Enabled And MenuItem(f, "Finger", "Verify").Enabled)
