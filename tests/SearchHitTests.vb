@@ -2,7 +2,7 @@
 Public Class SearchHitTests
 
     ''' <summary>clsBrinoFen as job 11 starts it: the first hit's fields, values and front image.</summary>
-    Private Function FirstHit(ByVal sData As String) As clsBrinoFen
+    Friend Shared Function FirstHit(ByVal sData As String) As clsBrinoFen
         Dim oImage() As Byte = IO.File.ReadAllBytes(SampleFile("hit1.jpg"))
         Return New clsBrinoFen With {.CommURL = sData, .FingerLookupEx = True, .FingerLookupExCount = 3, _
             .FingerLookupExFields = {"Name", "Sex", "Notes"}, _
