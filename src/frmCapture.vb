@@ -3561,10 +3561,6 @@ ErrorHandler:
 
         iRet = 0
 
-        If m_bTraining = False Then
-            CleanUp()
-        End If
-
         If bResetFirstTabDisplay = True Then
             m_sLocalDisplayFirstTab = "Image"
         End If
@@ -3573,35 +3569,41 @@ ErrorHandler:
 
         If m_bTraining = False Then
 
-            'Clear all the old data that is no longer valid
+            ' The hit is fetched before the shown one is cleared, so that a failed fetch leaves the
+            ' shown hit, its image included, as it is. One-element placeholders are kept until the
+            ' fetch fills them. The front image placeholder has length 1, which counts as no image.
+            Dim sFields() As String = New String(0) {}
+            Dim sValues() As String = New String(0) {}
+            Dim iCount As Integer = 0
+            Dim oFrontImage() As Byte = New Byte(0) {}
+
             m_oMUGPDACommXML.CommURL = m_sCommURL
-
-            m_iFingerLookupExCount = 0
-            m_iImageTabNumber = -1
-            ' One-element placeholders are kept until the fetch fills them. The front image
-            ' placeholder has length 1, which counts as no image.
-            m_sFingerLookupExFields = New String(0) {}
-            m_sFingerLookupExValues = New String(0) {}
-            m_oFingerLookupExFrontImageByteArray = New Byte(0) {}
-
-            ' Setting this to Nothing makes RetrievePalmFieldsLl rebuild the fields from the new
-            ' hit's names.
-            m_cPalmFields = Nothing
-
-            CleanUp()
 
             iRet = m_oMUGPDACommXML.FPSSearchFetchResult(m_sSearchKey, _
                                                          m_iCurHit, _
-                                                         m_sFingerLookupExFields, _
-                                                         m_sFingerLookupExValues, _
-                                                         m_iFingerLookupExCount, _
-                                                         m_oFingerLookupExFrontImageByteArray)
+                                                         sFields, _
+                                                         sValues, _
+                                                         iCount, _
+                                                         oFrontImage)
 
             If iRet <> 0 Then
                 m_sLastError = m_oMUGPDACommXML.LastError
                 m_oMUGPDADisplayStatus.HideStatus()
                 Return 1
             End If
+
+            'Clear all the old data that is no longer valid
+            CleanUp()
+
+            m_iFingerLookupExCount = iCount
+            m_iImageTabNumber = -1
+            m_sFingerLookupExFields = sFields
+            m_sFingerLookupExValues = sValues
+            m_oFingerLookupExFrontImageByteArray = oFrontImage
+
+            ' Setting this to Nothing makes RetrievePalmFieldsLl rebuild the fields from the new
+            ' hit's names.
+            m_cPalmFields = Nothing
 
             ' GetImageLength gives 0 when the fetch left the array as Nothing.
             m_lFingerLookupExFrontImageLength = GetImageLength(m_oFingerLookupExFrontImageByteArray)

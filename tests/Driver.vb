@@ -49,9 +49,12 @@ Module Driver
                     oFailure = ex
                 End Try
             End Sub
+        Dim oOnError As Threading.ThreadExceptionEventHandler = Sub(sender, e) oFailure = e.Exception
+        AddHandler Application.ThreadException, oOnError
         oTimer.Start()
         oBrinoFen.Display()
         oTimer.Dispose()
+        RemoveHandler Application.ThreadException, oOnError
         If oFailure IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(oFailure).Throw()
         Assert.Equal(oSteps.Length, iStep)
     End Sub

@@ -37,4 +37,68 @@ Public Class SearchHitTests
         Assert.Empty(OpenForms())
     End Sub
 
+    <Fact>
+    Public Sub Job12_PagesThroughTheHitsWithinOneAndN()
+        Dim oBrinoFen As clsBrinoFen = FirstHit(CopySample())
+        oBrinoFen.FingerLookupExValues(0) = "J. Roe, as passed"
+        Drive(oBrinoFen, _
+              Answer("ftFPSearch", "Verified"), _
+              Press("<"), Check(Sub(f) Assert.Equal("J. Roe, as passed", Input(f, "Name").Text)), _
+              Press(">"), _
+              Check(Sub(f)
+                        Assert.Equal({"John Doe", "Male", "41"}, {"Name", "Sex", "Age"}.Select(Function(p) Input(f, p).Text))
+                        Assert.Equal("Hit 2 of 2", HitLabel(f).Text)
+                        Assert.Equal("Image", Tabs(f).SelectedTab.Text)
+                    End Sub), _
+              Press(">"), Check(Sub(f) Assert.Equal("Hit 2 of 2", HitLabel(f).Text)), _
+              Press("<"), Check(Sub(f) Assert.Equal("Jane Roe", Input(f, "Name").Text)), _
+              Check(Sub(f) Input(f, "Name").Text = "typed over"), _
+              Menu("Refresh Data"), _
+              Check(Sub(f)
+                        Assert.Equal("Jane Roe", Input(f, "Name").Text)
+                        Assert.Equal("Hit 1 of 2", HitLabel(f).Text)
+                    End Sub), _
+              Press("Cancel"))
+    End Sub
+
+    <Fact>
+    Public Sub Job12_TrainingFetchesNothingAndAMissingHitKeepsTheShownOne()
+        Dim oBrinoFen As clsBrinoFen = FirstHit(CopySample())
+        oBrinoFen.Training = True
+        Drive(oBrinoFen, _
+              Answer("ftFPSearch", "Verified"), _
+              Press(">"), _
+              Check(Sub(f)
+                        Assert.Equal("Hit 2 of 2", HitLabel(f).Text)
+                        Assert.Equal("Jane Roe", Input(f, "Name").Text)
+                    End Sub), _
+              Press("Cancel"))
+        oBrinoFen = FirstHit(CopySample())
+        oBrinoFen.NumHits = 3
+        Drive(oBrinoFen, _
+              Answer("ftFPSearch", "Verified"), _
+              Press(">"), Press(">"), _
+              Answer("Capture", "Search hit 3 not found for key S1"), _
+              Check(Sub(f)
+                        Assert.Equal("Hit 2 of 3", HitLabel(f).Text)
+                        Assert.Equal("John Doe", Input(f, "Name").Text)
+                    End Sub), _
+              Press("Cancel"))
+    End Sub
+
+    <Fact>
+    Public Sub FingerLookupAndFPSearchHitShowTheRecordWithTheResponseOnce()
+        For Each sMode As String In {"FingerLookup", "FPSearchHit"}
+            Dim oBrinoFen As clsBrinoFen = StoredRecord(CopySample())
+            GetType(clsBrinoFen).GetProperty(sMode).SetValue(oBrinoFen, True)
+            Drive(oBrinoFen, _
+                  Answer("ftFPSearch", "Verified"), _
+                  Check(Sub(f)
+                            Assert.Equal("Jane Roe", Input(f, "Name").Text)
+                            Assert.Equal(sMode = "FPSearchHit", Find(Of Button)(f, "Save").Visible)
+                        End Sub), _
+                  Press("Cancel"))
+        Next
+    End Sub
+
 End Class
