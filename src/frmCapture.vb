@@ -21,7 +21,7 @@ Partial Public Class frmCapture
 
     ''' <summary>
     ''' Every local file (ldb\ records, images, templates, FingerImage.bmp) is placed relative to
-    ''' the application's directory, and this path ends with a backslash.
+    ''' the library's directory, and this path ends with a backslash.
     ''' </summary>
     Dim m_sPath As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.Location) & "\"
 
