@@ -64,9 +64,7 @@ Namespace MUGPDACommXML
                 m_iReturnValue = 0
                 Select Case Name
                     Case "PalmFieldsRetrieveByDB"
-                        Dim oRows As List(Of DataRow) = Pick(oData, "PalmFields", "D_ID", ParamValue(Params, "D_ID"))
-                        oRows.Sort(Function(a, b) Val(ColumnValue(a, "DisplayOrder")).CompareTo(Val(ColumnValue(b, "DisplayOrder"))))
-                        SetResult(oRows, "PF_ID", "F_ID", "FieldTypeCode", "Prompt", "Disabled", "DisplayOrder", "Tag", "CT_ID", "MaxLen")
+                        SetResult(PalmFieldsOf(oData, ParamValue(Params, "D_ID")), "PF_ID", "F_ID", "FieldTypeCode", "Prompt", "Disabled", "DisplayOrder", "Tag", "CT_ID", "MaxLen")
                     Case "PalmFingerFieldsRetrieve"
                         SetResult(Pick(oData, "FingerFields", "D_ID", ParamValue(Params, "D_ID")), _
                                   "ImageF_ID", "ImagePrompt", "ImageTag", "ImageD_ID")

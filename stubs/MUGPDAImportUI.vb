@@ -67,7 +67,7 @@ Namespace MUGPDAImportUI
                     sCategoryCode = ColumnValue(oField, "ObjectCategoryCode")
                     sPrompt = ColumnValue(oField, "Prompt")
                 Next
-                AddRow(oData, "Objects", "O_ID", "{" & Guid.NewGuid().ToString().ToUpper() & "}", _
+                AddRow(oData, "Objects", "O_ID", NewId(), _
                        "R_ID", If(R_ID <> "", R_ID, Parent_R_ID), "D_ID", D_ID, "F_ID", F_ID, "Finger", Finger, _
                        "ObjectCategoryCode", sCategoryCode, "Prompt", sPrompt, _
                        "ObjectFormatCode", GetImageTypeFileExtension(), "Blob", Convert.ToBase64String(ImageByteArray))

@@ -37,8 +37,7 @@ Namespace MUGPDARecordDB
                 End If
                 _PreFillProc = ColumnValue(oDatabases(0), "PreFillProc")
                 _PostFillProc = ColumnValue(oDatabases(0), "PostFillProc")
-                m_oFields = Pick(oData, "PalmFields", "D_ID", D_ID)
-                m_oFields.Sort(Function(a, b) Val(ColumnValue(a, "DisplayOrder")).CompareTo(Val(ColumnValue(b, "DisplayOrder"))))
+                m_oFields = PalmFieldsOf(oData, D_ID)
                 Return 0
             Catch ex As Exception
                 LastError = ex.Message
@@ -137,7 +136,7 @@ Namespace MUGPDARecordDB
             Try
                 Dim oData As DataSet = LoadData(CommURL)
                 If R_ID = "" Then
-                    R_ID = "{" & Guid.NewGuid().ToString().ToUpper() & "}"
+                    R_ID = NewId()
                     If Top_R_ID = "" Then Top_R_ID = R_ID
                     AddRow(oData, "Records", "R_ID", R_ID, "D_ID", D_ID, "Top_R_ID", Top_R_ID, "Parent_R_ID", Parent_R_ID)
                 End If

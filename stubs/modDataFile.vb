@@ -29,6 +29,18 @@ Friend Module modDataFile
         Return oRows
     End Function
 
+    ''' <summary>The PalmFields of a database, in display order (as a number).</summary>
+    Function PalmFieldsOf(ByVal oData As DataSet, ByVal sD_ID As String) As List(Of DataRow)
+        Dim oRows As List(Of DataRow) = Pick(oData, "PalmFields", "D_ID", sD_ID)
+        oRows.Sort(Function(a, b) Val(ColumnValue(a, "DisplayOrder")).CompareTo(Val(ColumnValue(b, "DisplayOrder"))))
+        Return oRows
+    End Function
+
+    ''' <summary>A new record or object id: "{GUID}" in upper case.</summary>
+    Function NewId() As String
+        Return "{" & Guid.NewGuid().ToString().ToUpper() & "}"
+    End Function
+
     ''' <summary>A column's text, "" where the row has no value or its table no such column.</summary>
     Function ColumnValue(ByVal oRow As DataRow, ByVal sColumn As String) As String
         If Not oRow.Table.Columns.Contains(sColumn) OrElse oRow.IsNull(sColumn) Then Return ""
