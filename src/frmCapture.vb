@@ -3592,7 +3592,11 @@ ErrorHandler:
                 Return 1
             End If
 
-            'Clear all the old data that is no longer valid
+            'Clear all the old data that is no longer valid. The old pages are disposed first: a
+            'page only taken off the tabs can still be painted, with the bitmaps CleanUp disposes.
+            For iPage As Integer = tabLayout.TabPages.Count - 1 To 0 Step -1
+                tabLayout.TabPages(iPage).Dispose()
+            Next
             CleanUp()
 
             m_iFingerLookupExCount = iCount

@@ -41,19 +41,24 @@ Public Class SearchHitTests
     Public Sub Job12_PagesThroughTheHitsWithinOneAndN()
         Dim oBrinoFen As clsBrinoFen = FirstHit(CopySample())
         oBrinoFen.FingerLookupExValues(0) = "J. Roe, as passed"
+        oBrinoFen.CompareImageByteArray = IO.File.ReadAllBytes(SampleFile("face.jpg"))
+        oBrinoFen.CompareImageLength = oBrinoFen.CompareImageByteArray.Length
+        ' Each page turn starts from the Comp Image tab, whose picture is rebuilt with the hit.
+        Dim oOnCompImage As Func(Of Boolean) = Check(Sub(f) Tabs(f).SelectedIndex = Array.IndexOf(PageTitles(f), "Comp Image"))
         Drive(oBrinoFen, _
               Answer("ftFPSearch", "Verified"), _
               Press("<"), Check(Sub(f) Assert.Equal("J. Roe, as passed", Input(f, "Name").Text)), _
-              Press(">"), _
+              oOnCompImage, Press(">"), _
               Check(Sub(f)
                         Assert.Equal({"John Doe", "Male", "41"}, {"Name", "Sex", "Age"}.Select(Function(p) Input(f, p).Text))
                         Assert.Equal("Hit 2 of 2", HitLabel(f).Text)
                         Assert.Equal("Image", Tabs(f).SelectedTab.Text)
+                        Assert.NotNull(Picture(f, "Comp Image"))
                     End Sub), _
               Press(">"), Check(Sub(f) Assert.Equal("Hit 2 of 2", HitLabel(f).Text)), _
-              Press("<"), Check(Sub(f) Assert.Equal("Jane Roe", Input(f, "Name").Text)), _
+              oOnCompImage, Press("<"), Check(Sub(f) Assert.Equal("Jane Roe", Input(f, "Name").Text)), _
               Check(Sub(f) Input(f, "Name").Text = "typed over"), _
-              Menu("Refresh Data"), _
+              oOnCompImage, Menu("Refresh Data"), _
               Check(Sub(f)
                         Assert.Equal("Jane Roe", Input(f, "Name").Text)
                         Assert.Equal("Hit 1 of 2", HitLabel(f).Text)
