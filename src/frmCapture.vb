@@ -844,8 +844,8 @@ ErrorHandler:
     End Function
 
     ''' <summary>
-    ''' Builds m_cPalmFields only when it is Nothing. In FingerLookupEx mode every field is
-    ''' Alphanumeric, with prompt and tag both set to the field name from the search result.
+    ''' Builds m_cPalmFields only when it is Nothing or empty. In FingerLookupEx mode every field
+    ''' is Alphanumeric, with prompt and tag both set to the field name from the search result.
     ''' Otherwise the fields come from the server for D_ID.
     ''' </summary>
     Private Function RetrievePalmFieldsLl() As Integer
@@ -854,7 +854,7 @@ ErrorHandler:
 
         Dim iRet As Integer
 
-        If m_cPalmFields Is Nothing Then
+        If m_cPalmFields Is Nothing OrElse m_cPalmFields.Count = 0 Then
 
             If m_bFingerLookupEx = True Then
                 If m_iFingerLookupExCount < 1 Then
@@ -2041,10 +2041,13 @@ ErrorHandler:
 
             sLine = tr.ReadLine()
 
-            ' Reading stops at the first line starting with "Z" or with a DWPEXPORTIMAGE,
-            ' DWPEXPORTPRINT or DWPEXPORTTEMPLATE tag. SaveLocalRecord writes all field lines
-            ' before any of those, so only field lines reach the parsing below.
-            If Mid(sLine, 1, Len("Z")) = "Z" Then
+            ' Reading stops at the "Z" line, at the end of a file cut short after its R_ID line, or
+            ' at the first line starting with a DWPEXPORTIMAGE, DWPEXPORTPRINT or DWPEXPORTTEMPLATE
+            ' tag. SaveLocalRecord writes all field lines before any of those, so only field lines
+            ' reach the parsing below.
+            If sLine = "Z" Then
+                bDone = True
+            ElseIf sLine Is Nothing And iLineCount > 0 Then
                 bDone = True
             ElseIf Mid(sLine, 1, Len("DWPEXPORTIMAGE")) = "DWPEXPORTIMAGE" Then
                 bDone = True
@@ -2069,6 +2072,7 @@ ErrorHandler:
                     ' rejects the whole file.
                     If Trim(Mid(sLine, 1, 128)) <> "R_ID" Then
                         m_sLastError = "Expected R_ID first column - read " & Trim(Mid(sLine, 1, 128))
+                        tr.Close()
                         Return 1
                     End If
                     sData(iLineCount) = Trim(Mid(sLine, 129))
@@ -2097,6 +2101,9 @@ ErrorHandler:
 
 ErrorHandler:
         m_sLastError = "frmCapture.GetDataFromLocalDataFile: " & Err.Number & " - " & Err.Description
+        If Not tr Is Nothing Then
+            tr.Close()
+        End If
         Return 1
 
     End Function
@@ -2892,7 +2899,7 @@ ErrorHandler:
             .Password = m_sPassword
             .Site = m_sSite
             .SI_ID = m_sSI_ID
-            .Top_D_ID = m_sD_ID
+            .Top_D_ID = m_sTop_D_ID
             .Parent_D_ID = m_sParent_D_ID
             .D_ID = m_sD_ID
             .Top_R_ID = m_sTop_R_ID
@@ -3613,6 +3620,16 @@ ErrorHandler:
             m_lFingerLookupExFrontImageLength = GetImageLength(m_oFingerLookupExFrontImageByteArray)
         Else
             System.Threading.Thread.Sleep(1500)
+
+            ' The hit is shown again from the same data. DisplayInit makes new pages and bitmaps,
+            ' so the old ones are freed here, the pages before the bitmaps they show.
+            For iPage As Integer = tabLayout.TabPages.Count - 1 To 0 Step -1
+                tabLayout.TabPages(iPage).Dispose()
+            Next
+            If Not m_oFrontViewBitmap Is Nothing Then m_oFrontViewBitmap.Dispose()
+            If Not m_oCompareBitmap Is Nothing Then m_oCompareBitmap.Dispose()
+            m_oFrontViewBitmap = Nothing
+            m_oCompareBitmap = Nothing
         End If
 
         m_oMUGPDADisplayStatus.HideStatus()

@@ -193,6 +193,9 @@ ErrorHandler:
 
 ErrorHandler:
         m_sLastError = "Error (DisplayImages - " & sTest & "): " & Err.Number & " - " & Err.Description
+        If Not oCompareBitmap Is Nothing And Me.pbCompare.Image Is Nothing Then
+            oCompareBitmap.Dispose()
+        End If
 
     End Function
 

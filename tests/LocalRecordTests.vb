@@ -59,6 +59,19 @@ Public Class LocalRecordTests
     End Sub
 
     <Fact>
+    Public Sub Job5_ReadsAFieldWhosePromptStartsWithZAndAFileCutShortOfItsEndLine()
+        Const sR_ID As String = "{0C5D7A12-4E3B-4F6A-8B2C-1D9E0F3A5B77}"
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetDirectoryName(m_sLocalFile), sR_ID & ".ldb")
+        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(sFile))
+        IO.File.WriteAllLines(sFile, {Pad("R_ID") & sR_ID, _
+                                      Pad("Zone") & Pad("Zone") & Pad("Alphanumeric") & Pad("10") & "North", _
+                                      Pad("Name") & Pad("Name") & Pad("Alphanumeric") & Pad("40") & "Jane Roe"})
+        Drive(LocalRecord(sR_ID), _
+              Check(Sub(f) Assert.Equal({"North", "Jane Roe"}, {Input(f, "Zone").Text, Input(f, "Name").Text})), _
+              Press("Cancel"))
+    End Sub
+
+    <Fact>
     Public Sub Job10_VerifiesAFingerAgainstTheLocalTemplate()
         SaveLocal()
         Drive(LocalRecord(), _

@@ -47,6 +47,13 @@ Public Class ServerRecordTests
     End Sub
 
     <Fact>
+    Public Sub Job1_LoadsTheFieldsWhenPalmFieldsIsEmpty()
+        Dim oBrinoFen As clsBrinoFen = StoredRecord(CopySample())
+        oBrinoFen.PalmFields = New Collection
+        Drive(oBrinoFen, Check(Sub(f) Assert.Equal("Jane Roe", Input(f, "Name").Text)), Press("Cancel"))
+    End Sub
+
+    <Fact>
     Public Sub Job2_CreatesANewRecordAndShowsThePrefill()
         Dim sData As String = CopySample()
         Dim oBrinoFen As clsBrinoFen = StoredRecord(sData)
