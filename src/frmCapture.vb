@@ -714,7 +714,7 @@ ErrorHandler:
         Dim iTop As Long
         Dim iLeft As Long
 
-        oMUGPDADisplayForm.GetWorkingDimensions(Me, iTop, iAvailableWidth, iAvailableHeight, iLeft, InputPanel1)
+        oMUGPDADisplayForm.GetWorkingDimensions(Me, iTop, iLeft, iAvailableHeight, iAvailableWidth, InputPanel1)
 
         btnCancel.Top = iTop + iAvailableHeight - (btnCancel.Height + 8)
         btnSave.Top = btnCancel.Top
@@ -763,12 +763,12 @@ ErrorHandler:
         Dim iRet As Integer
 
         If m_cPalmFields Is Nothing Then
-            iRet = RetrievePalmFieldsLl()
+            iRet = LoadPalmFields()
             If iRet <> 0 Then
                 Return 1
             End If
         ElseIf m_cPalmFields.Count = 0 Then
-            iRet = RetrievePalmFieldsLl()
+            iRet = LoadPalmFields()
             If iRet <> 0 Then
                 Return 1
             End If
@@ -848,7 +848,7 @@ ErrorHandler:
     ''' is Alphanumeric, with prompt and tag both set to the field name from the search result.
     ''' Otherwise the fields come from the server for D_ID.
     ''' </summary>
-    Private Function RetrievePalmFieldsLl() As Integer
+    Private Function LoadPalmFields() As Integer
 
         On Error GoTo ErrorHandler
 
@@ -982,7 +982,7 @@ ErrorHandler:
         Return 0
 
 ErrorHandler:
-        m_sLastError = "frmCapture.RetrievePalmFieldsLl: " & Err.Number & " - " & Err.Description
+        m_sLastError = "frmCapture.LoadPalmFields: " & Err.Number & " - " & Err.Description
         Return 1
 
     End Function
@@ -1717,17 +1717,17 @@ ErrorHandler:
 
         Dim bMultilineField As Boolean
         Dim bLargeField As Boolean
-        Dim bHandled As Boolean
+        Dim bNewPage As Boolean
         Dim iRet As Integer
         Dim lTabIndex As Long
-        Dim lLeftStart As Long = 5
+        Dim lTopStart As Long = 5
         Dim lControlMaxWidth As Long
         Dim lControlHeight As Long = 24
         Dim lPromptLeft As Long = 5
         Dim lInputTop As Long
         Dim lInputLeft As Long
         Dim oPalmField As MUGPDAClass.clsPalmField
-        Dim cTabPage As TabPage
+        Dim oTabPage As TabPage
         Dim lControlIndex As Long
 
         Dim oNewControl As Control
@@ -1740,16 +1740,16 @@ ErrorHandler:
 
         lTabIndex = 1
 
-        cTabPage = New TabPage
-        cTabPage.Text = "Data"
-        tabLayout.Controls.Add(cTabPage)
+        oTabPage = New TabPage
+        oTabPage.Text = "Data"
+        tabLayout.Controls.Add(oTabPage)
 
         ' Prompt and input each take half the page less 10 px. On a page 226 px wide that gives
         ' width 103, with prompts at 5 and inputs at 5 + 103 + 5 = 113.
-        lControlMaxWidth = CType(cTabPage.Width / 2 - 10, Integer)
+        lControlMaxWidth = CType(oTabPage.Width / 2 - 10, Integer)
         lInputLeft = lPromptLeft + lControlMaxWidth + 5
-        ' lLeftStart (5) also serves as the top of the first row on each page.
-        lInputTop = lLeftStart
+        ' The first row on each page starts lTopStart (5) px from the top.
+        lInputTop = lTopStart
 
         For lControlIndex = 1 To m_cPalmFields.Count()
 
@@ -1779,40 +1779,40 @@ ErrorHandler:
                 bLargeField = True
             End If
 
-            bHandled = False
+            bNewPage = False
 
             If bMultilineField Then
                 ' A multiline field opens a new page unless the current page is still empty.
-                If lInputTop > lLeftStart Then
-                    bHandled = True
+                If lInputTop > lTopStart Then
+                    bNewPage = True
                 End If
             ElseIf bLargeField Then
                 ' A large field needs two rows of 24 px.
-                If lInputTop + (lControlHeight * 2) > (cTabPage.Height - 5) Then
-                    bHandled = True
+                If lInputTop + (lControlHeight * 2) > (oTabPage.Height - 5) Then
+                    bNewPage = True
                 End If
             Else
-                If lInputTop + lControlHeight > (cTabPage.Height - 5) Then
-                    bHandled = True
+                If lInputTop + lControlHeight > (oTabPage.Height - 5) Then
+                    bNewPage = True
                 End If
             End If
 
-            If bHandled Then
+            If bNewPage Then
                 lTabIndex = lTabIndex + 1
-                cTabPage = New TabPage
-                cTabPage.Text = lTabIndex.ToString
+                oTabPage = New TabPage
+                oTabPage.Text = lTabIndex.ToString
                 ' Extra pages are numbered 2, 3 and so on. A multiline field's page is titled with
                 ' its prompt, with colons removed.
                 If bMultilineField Then
-                    cTabPage.Text = Trim(Replace(oPalmField.Prompt, ":", ""))
+                    oTabPage.Text = Trim(Replace(oPalmField.Prompt, ":", ""))
                 End If
-                tabLayout.Controls.Add(cTabPage)
+                tabLayout.Controls.Add(oTabPage)
 
-                lInputTop = lLeftStart
+                lInputTop = lTopStart
             End If
 
             If bMultilineField = False Then
-                iRet = DisplayLayoutPrompt(oPalmField, cTabPage, New Point(lPromptLeft, lInputTop), New Size(lControlMaxWidth, lControlHeight), sError)
+                iRet = DisplayLayoutPrompt(oPalmField, oTabPage, New Point(lPromptLeft, lInputTop), New Size(lControlMaxWidth, lControlHeight), sError)
                 If iRet <> 0 Then
                     m_sLastError = sError
                     Return 1
@@ -1820,7 +1820,7 @@ ErrorHandler:
             End If
 
             If bMultilineField Then
-                iRet = DisplayLayoutInput(oPalmField, cTabPage, New Point(lPromptLeft, lInputTop), New Size(lInputLeft + lControlMaxWidth - lPromptLeft, cTabPage.Height - lInputTop - 5), oNewControl, sError)
+                iRet = DisplayLayoutInput(oPalmField, oTabPage, New Point(lPromptLeft, lInputTop), New Size(lInputLeft + lControlMaxWidth - lPromptLeft, oTabPage.Height - lInputTop - 5), oNewControl, sError)
                 If iRet <> 0 Then
                     Return 1
                 End If
@@ -1836,12 +1836,12 @@ ErrorHandler:
 
                 lInputTop = lInputTop + lControlHeight + 5
 
-                iRet = DisplayLayoutInput(oPalmField, cTabPage, New Point(lPromptLeft, lInputTop), New Size(lInputLeft + lControlMaxWidth - lPromptLeft, lControlHeight), oNewControl, sError)
+                iRet = DisplayLayoutInput(oPalmField, oTabPage, New Point(lPromptLeft, lInputTop), New Size(lInputLeft + lControlMaxWidth - lPromptLeft, lControlHeight), oNewControl, sError)
                 If iRet <> 0 Then
                     Return 1
                 End If
             Else
-                iRet = DisplayLayoutInput(oPalmField, cTabPage, New Point(lInputLeft, lInputTop), New Size(lControlMaxWidth, lControlHeight), oNewControl, sError)
+                iRet = DisplayLayoutInput(oPalmField, oTabPage, New Point(lInputLeft, lInputTop), New Size(lControlMaxWidth, lControlHeight), oNewControl, sError)
                 If iRet <> 0 Then
                     Return 1
                 End If
@@ -1853,7 +1853,7 @@ ErrorHandler:
 
             If bMultilineField Then
                 ' Setting the top to the page height forces the next field onto a new page.
-                lInputTop = cTabPage.Height
+                lInputTop = oTabPage.Height
             Else
                 ' The row step is 24 + 5 = 29 px, or 24 + 20 = 44 px on the hardware string tested
                 ' here.
@@ -1882,16 +1882,14 @@ ErrorHandler:
         Dim lControlIndex As Long
         Dim oPalmField As MUGPDAClass.clsPalmField
         Dim sError As String
-        Dim sDisplayedValue As String
+        Dim sFieldTypeCode As String
         Dim sValue As String
 
         For lControlIndex = 1 To m_cPalmFields.Count()
 
             oPalmField = m_cPalmFields.Item(lControlIndex)
 
-            ' GetValueForField's second argument is the field type code, so sDisplayedValue here
-            ' carries the type code into SetLayoutInputValue, not a displayed value.
-            iRet = GetValueForField(oPalmField, sDisplayedValue, sValue)
+            iRet = GetValueForField(oPalmField, sFieldTypeCode, sValue)
             If iRet <> 0 Then
                 Return 1
             End If
@@ -1900,7 +1898,7 @@ ErrorHandler:
             ' shows the rule.
             sValue = GetDisplayText(sValue)
 
-            iRet = SetLayoutInputValue(m_cControls, oPalmField.Tag, sDisplayedValue, sValue, sError)
+            iRet = SetLayoutInputValue(m_cControls, oPalmField.Tag, sFieldTypeCode, sValue, sError)
             If iRet <> 0 Then
                 m_sLastError = sError
                 Return 1
@@ -2116,7 +2114,7 @@ ErrorHandler:
 
         On Error GoTo ErrorHandler
 
-        Dim iStep As String = "start"
+        Dim sStep As String = "start"
 
         Dim iRet As Integer
         Dim bFrontViewFound As Boolean
@@ -2135,7 +2133,7 @@ ErrorHandler:
             Exit Function
         End If
 
-        iStep = "get"
+        sStep = "get"
 
         bFrontViewFound = False
 
@@ -2152,9 +2150,9 @@ ErrorHandler:
 
         If bFrontViewFound Then
 
-            ' iStep names the last step reached and goes into the error text. The stream steps
+            ' sStep names the last step reached and goes into the error text. The stream steps
             ' also record the blob length.
-            iStep = "retb"
+            sStep = "retb"
 
             With m_oMUGPDACommXML
                 .CommURL = m_sCommURL
@@ -2175,7 +2173,7 @@ ErrorHandler:
 
             ' Only server records log an ObjectView, and a failed log fails the display.
             If m_bLocal = False And m_bFingerLookupEx = False Then
-                iStep = "log"
+                sStep = "log"
 
                 Dim sError As String = ""
                 iRet = LogActionWithObject(m_sCommURL, m_sSQLServer, m_sDSN, _
@@ -2189,35 +2187,35 @@ ErrorHandler:
                 End If
             End If
 
-            iStep = "new stream :: " & CType(m_cImages(lIndex), MUGPDAClass.clsObject).Blob.Length
+            sStep = "new stream :: " & CType(m_cImages(lIndex), MUGPDAClass.clsObject).Blob.Length
             oInputStream = New System.IO.MemoryStream(CType(m_cImages(lIndex), MUGPDAClass.clsObject).Blob)
 
-            iStep = "new bmp fs :: " & CType(m_cImages(lIndex), MUGPDAClass.clsObject).Blob.Length
+            sStep = "new bmp fs :: " & CType(m_cImages(lIndex), MUGPDAClass.clsObject).Blob.Length
             m_oFrontViewBitmap = New Bitmap(oInputStream)
 
             oInputStream.Close()
 
-            iStep = "new tab"
+            sStep = "new tab"
             oTabPage = New TabPage
             oTabPage.Text = "Image"
             tabLayout.Controls.Add(oTabPage)
             ' This is the index of the tab just added, which DisplayInit later selects.
             m_iImageTabNumber = tabLayout.Controls.Count - 1
 
-            iStep = "new pb"
+            sStep = "new pb"
             oPictureBox = New PictureBox
             oTabPage.Controls.Add(oPictureBox)
 
             lTabHeight = oTabPage.Height
             lTabWidth = oTabPage.Width
 
-            iStep = "factor1"
+            sStep = "factor1"
             ' The height is fitted first, with the width as fallback. On a 226 x 200 page, a 480 x
             ' 640 image gets 200 / 640 = 0.3125, giving 150 x 200. A 640 x 480 image would be 267
             ' px wide at 200 / 480, so it gets 226 / 640 = 0.353, giving 226 x 169.
             dblImageToTabRatio = lTabHeight / m_oFrontViewBitmap.Height()
             If m_oFrontViewBitmap.Width() * dblImageToTabRatio > lTabWidth Then
-                iStep = "factor2"
+                sStep = "factor2"
                 dblImageToTabRatio = lTabWidth / m_oFrontViewBitmap.Width()
                 If m_oFrontViewBitmap.Height() * dblImageToTabRatio > lTabHeight Then
                     m_sLastError = "Error trying to scale the image"
@@ -2225,19 +2223,19 @@ ErrorHandler:
                 End If
             End If
 
-            iStep = "size"
+            sStep = "size"
             oPictureBox.Height = CType(m_oFrontViewBitmap.Height() * dblImageToTabRatio, Integer)
             oPictureBox.Width = CType(m_oFrontViewBitmap.Width() * dblImageToTabRatio, Integer)
 
-            iStep = "loc"
+            sStep = "loc"
             oPictureBox.Top = 5
             ' The picture is centred on the form width, not the tab width.
             oPictureBox.Left = CType((Me.Width() - oPictureBox.Width()) / 2, Integer)
 
-            iStep = "size2"
+            sStep = "size2"
             oPictureBox.SizeMode = PictureBoxSizeMode.StretchImage
 
-            iStep = "img"
+            sStep = "img"
             ' The bitmap stays referenced by the picture box and m_oFrontViewBitmap until CleanUp
             ' disposes it. The verify response also shows it.
             oPictureBox.Image = m_oFrontViewBitmap
@@ -2248,7 +2246,7 @@ ErrorHandler:
         Exit Function
 
 ErrorHandler:
-        m_sLastError = "frmCapture.DisplayFrontViewImage (" & iStep & "): " & Err.Number & " - " & Err.Description
+        m_sLastError = "frmCapture.DisplayFrontViewImage (" & sStep & "): " & Err.Number & " - " & Err.Description
         Return 1
 
     End Function
@@ -2260,7 +2258,7 @@ ErrorHandler:
 
         On Error GoTo ErrorHandler
 
-        Dim iStep As String = "start"
+        Dim sStep As String = "start"
 
         Dim lTabHeight As Long
         Dim lTabWidth As Long
@@ -2276,20 +2274,20 @@ ErrorHandler:
             Exit Function
         End If
 
-        iStep = "new stream :: " & m_lCompareImageLength
+        sStep = "new stream :: " & m_lCompareImageLength
         oInputStream = New System.IO.MemoryStream(m_oCompareImageByteArray)
 
-        iStep = "new bmp :: " & m_oCompareImageByteArray.Length.ToString
+        sStep = "new bmp :: " & m_oCompareImageByteArray.Length.ToString
         m_oCompareBitmap = New Bitmap(oInputStream)
 
         oInputStream.Close()
 
-        iStep = "new tab"
+        sStep = "new tab"
         oTabPage = New TabPage
         oTabPage.Text = "Comp Image"
         tabLayout.Controls.Add(oTabPage)
 
-        iStep = "new pb"
+        sStep = "new pb"
         oPictureBox = New PictureBox
         oTabPage.Controls.Add(oPictureBox)
 
@@ -2324,7 +2322,7 @@ ErrorHandler:
         Exit Function
 
 ErrorHandler:
-        m_sLastError = "frmCapture.DisplayCompareImage (" & iStep & "): " & Err.Number & " - " & Err.Description
+        m_sLastError = "frmCapture.DisplayCompareImage (" & sStep & "): " & Err.Number & " - " & Err.Description
         Return 1
 
     End Function
@@ -2500,7 +2498,7 @@ ErrorHandler:
         Dim iRet As Integer
         Dim lIndex As Integer
         Dim oPalmField As MUGPDAClass.clsPalmField
-        Dim sDisplayedValue As String
+        Dim sError As String
         Dim sValue As String
 
         SaveRecordForEnroll = 1
@@ -2510,9 +2508,9 @@ ErrorHandler:
 
             oPalmField = oEnumerator.Current
 
-            iRet = GetLayoutInputValue(m_cControls, oPalmField.Tag, oPalmField.FieldTypeCode, sValue, sDisplayedValue)
+            iRet = GetLayoutInputValue(m_cControls, oPalmField.Tag, oPalmField.FieldTypeCode, sValue, sError)
             If iRet <> 0 Then
-                m_sLastError = sDisplayedValue
+                m_sLastError = sError
                 Return 1
             End If
             sValue = Trim(sValue)
@@ -2619,7 +2617,7 @@ ErrorHandler:
         Dim lRowNumber As Long
         Dim oPalmField As MUGPDAClass.clsPalmField
         Dim sCodeId As String
-        Dim sDisplayedValue As String
+        Dim sError As String
         Dim sValue As String
         Dim sPrompt As String
         Dim sTag As String
@@ -2641,9 +2639,9 @@ ErrorHandler:
 
             oPalmField = oEnumerator.Current
 
-            iRet = GetLayoutInputValue(m_cControls, oPalmField.Tag, oPalmField.FieldTypeCode, sValue, sDisplayedValue)
+            iRet = GetLayoutInputValue(m_cControls, oPalmField.Tag, oPalmField.FieldTypeCode, sValue, sError)
             If iRet <> 0 Then
-                m_sLastError = sDisplayedValue
+                m_sLastError = sError
                 Return 1
             End If
 
@@ -2835,7 +2833,7 @@ ErrorHandler:
         Dim iRet As Integer
         Dim oPalmField As MUGPDAClass.clsPalmField
         Dim sCodeId As String
-        Dim sDisplayedValue As String
+        Dim sError As String
         Dim sValue As String
 
         SaveInputValuesInRecordDB = 1
@@ -2849,9 +2847,9 @@ ErrorHandler:
                 m_oRecordDB.ClearCodes(oPalmField.Tag)
             End If
 
-            iRet = GetLayoutInputValue(m_cControls, oPalmField.Tag, oPalmField.FieldTypeCode, sValue, sDisplayedValue)
+            iRet = GetLayoutInputValue(m_cControls, oPalmField.Tag, oPalmField.FieldTypeCode, sValue, sError)
             If iRet <> 0 Then
-                m_sLastError = sDisplayedValue
+                m_sLastError = sError
                 Return 1
             End If
             sValue = Trim(sValue)
@@ -3391,7 +3389,7 @@ ErrorHandler:
 
     End Function
 
-    Private Sub frmCancel_Closing(ByVal sender As System.Object, _
+    Private Sub frmCapture_Closing(ByVal sender As System.Object, _
                                   ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
         ' Restores the input panel state captured in Load, because init enables or disables the
         ' panel.
@@ -3612,7 +3610,7 @@ ErrorHandler:
             m_sFingerLookupExValues = sValues
             m_oFingerLookupExFrontImageByteArray = oFrontImage
 
-            ' Setting this to Nothing makes RetrievePalmFieldsLl rebuild the fields from the new
+            ' Setting this to Nothing makes LoadPalmFields rebuild the fields from the new
             ' hit's names.
             m_cPalmFields = Nothing
 
