@@ -1772,8 +1772,8 @@ ErrorHandler:
             ' A value containing CR or LF gets its own page. A single-line value over 15
             ' characters gets a full-width input on the row below its prompt. Anything shorter
             ' shares one row with its prompt.
-            If InStr(sValue, Chr(13)) > 0 Or _
-               InStr(sValue, Chr(10)) > 0 Then
+            If InStr(sValue, vbCr) > 0 Or _
+               InStr(sValue, vbLf) > 0 Then
                 bMultilineField = True
             ElseIf sValue.Length > 15 Then
                 bLargeField = True
@@ -1925,8 +1925,6 @@ ErrorHandler:
 
         Dim sCodeId As String
         Dim lIndex As Integer
-
-        GetValueForField = 1
 
         On Error GoTo ErrorHandler
 
@@ -2503,10 +2501,7 @@ ErrorHandler:
 
         SaveRecordForEnroll = 1
 
-        Dim oEnumerator As IEnumerator = m_cPalmFields.GetEnumerator
-        While oEnumerator.MoveNext()
-
-            oPalmField = oEnumerator.Current
+        For Each oPalmField In m_cPalmFields
 
             iRet = GetLayoutInputValue(m_cControls, oPalmField.Tag, oPalmField.FieldTypeCode, sValue, sError)
             If iRet <> 0 Then
@@ -2522,11 +2517,7 @@ ErrorHandler:
                 End If
             Next
 
-        End While
-
-        If TypeOf oEnumerator Is IDisposable Then
-            CType(oEnumerator, IDisposable).Dispose()
-        End If
+        Next
 
         Return 0
 
@@ -2614,7 +2605,6 @@ ErrorHandler:
         On Error GoTo ErrorHandler
 
         Dim iRet As Integer
-        Dim lRowNumber As Long
         Dim oPalmField As MUGPDAClass.clsPalmField
         Dim sCodeId As String
         Dim sError As String
@@ -2627,17 +2617,12 @@ ErrorHandler:
 
         SaveInputValuesLocal = 1
 
-        sPrompt = PadWithSpaces(Trim("R_ID"), 128)
+        sPrompt = PadWithSpaces("R_ID", 128)
         sMyLine = sPrompt & _
                     m_sR_ID
         oLocalFileStream.WriteLine(sMyLine)
 
-        lRowNumber = 1
-
-        Dim oEnumerator As IEnumerator = m_cPalmFields.GetEnumerator
-        While oEnumerator.MoveNext()
-
-            oPalmField = oEnumerator.Current
+        For Each oPalmField In m_cPalmFields
 
             iRet = GetLayoutInputValue(m_cControls, oPalmField.Tag, oPalmField.FieldTypeCode, sValue, sError)
             If iRet <> 0 Then
@@ -2665,7 +2650,7 @@ ErrorHandler:
             sPrompt = PadWithSpaces(Trim(oPalmField.Prompt), 128)
             sTag = PadWithSpaces(Trim(oPalmField.Tag), 128)
             sFieldTypeCode = PadWithSpaces(Trim(oPalmField.FieldTypeCode), 128)
-            sMaxLen = PadWithSpaces(Trim(CType(oPalmField.MaxLen, String)), 128)
+            sMaxLen = PadWithSpaces(Trim(oPalmField.MaxLen), 128)
 
             sMyLine = sPrompt & _
                       sTag & _
@@ -2675,13 +2660,7 @@ ErrorHandler:
 
             oLocalFileStream.WriteLine(sMyLine)
 
-            lRowNumber = lRowNumber + 1
-
-        End While
-
-        If TypeOf oEnumerator Is IDisposable Then
-            CType(oEnumerator, IDisposable).Dispose()
-        End If
+        Next
 
         Return 0
 
@@ -2730,7 +2709,7 @@ ErrorHandler:
         'Save the Front View image
         For lCount = 1 To m_cImages.Count
             m_oMUGPDADisplayStatus.DisplayStatus(Me.Text, "Saving Image Local")
-            oObject = CType(m_cImages(lCount), MUGPDAClass.clsObject)
+            oObject = m_cImages(lCount)
 
             If oObject.ObjectCategoryCode = "FaceFront" Then
                 If oObject.IsBlobRetrieved = False Then
@@ -2838,10 +2817,7 @@ ErrorHandler:
 
         SaveInputValuesInRecordDB = 1
 
-        Dim oEnumerator As IEnumerator = m_cPalmFields.GetEnumerator
-        While oEnumerator.MoveNext()
-
-            oPalmField = oEnumerator.Current
+        For Each oPalmField In m_cPalmFields
 
             If m_oRecordDB.IsFieldCoded(oPalmField.Tag) = True Then
                 m_oRecordDB.ClearCodes(oPalmField.Tag)
@@ -2863,11 +2839,7 @@ ErrorHandler:
                 m_oRecordDB.SetFieldVal(oPalmField.Tag, sValue)
             End If
 
-        End While
-
-        If TypeOf oEnumerator Is IDisposable Then
-            CType(oEnumerator, IDisposable).Dispose()
-        End If
+        Next
 
         Return 0
 
