@@ -506,7 +506,7 @@ Public Class clsBrinoFen
 				' This replaces the array the caller passed in with the one the form now holds. A
 				' caller that kept its own reference to the old array will not see the new values
 				' through it.
-				m_sFingerLookupExValues = (.FingerLookupExValues)
+				m_sFingerLookupExValues = .FingerLookupExValues
 				
 			End If
 			

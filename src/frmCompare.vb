@@ -98,28 +98,25 @@ ErrorHandler:
 
         On Error GoTo ErrorHandler
 
-        Dim iResult As Integer
         Dim oStream As IO.Stream
         Dim oCompareBitmap As Bitmap = Nothing
         Dim oBitmap As Bitmap = Nothing
         Dim lContainerHeight As Long
         Dim lContainerWidth As Long
-        Dim lWidth As Long
-        Dim lHeight As Long
 
         Dim dCompareScaleFactor As Double = 0
         Dim dScaleFactor As Double = 0
         ' Records the last step reached, so the error text shows where a failure happened.
-        Dim sTest As String = "begin"
+        Dim sStep As String = "begin"
 
         ' If either length is zero, both boxes stay hidden and the function still returns success.
         If m_lCompareImageLength > 0 And m_lImageLength > 0 Then
 
-            sTest = "1"
+            sStep = "1"
             oStream = New System.IO.MemoryStream(m_oCompareImage)
             oCompareBitmap = New Bitmap(oStream)
 
-            sTest = "2"
+            sStep = "2"
             oStream = New System.IO.MemoryStream(m_oImage)
             oBitmap = New Bitmap(oStream)
 
@@ -127,13 +124,13 @@ ErrorHandler:
             lContainerHeight = pbCompare.Height
             lContainerWidth = pbCompare.Width
 
-            sTest = "3"
+            sStep = "3"
             ' Fit by height first, then by width if too wide. For a 108x183 box and a 256x360
             ' bitmap: 183/360 = 0.508 makes it 130 wide, so the factor becomes 108/256 = 0.422,
             ' giving 108x152.
             dCompareScaleFactor = lContainerHeight / oCompareBitmap.Height
             If oCompareBitmap.Width * dCompareScaleFactor > lContainerWidth Then
-                sTest = "4"
+                sStep = "4"
                 dCompareScaleFactor = lContainerWidth / oCompareBitmap.Width
                 If oCompareBitmap.Height * dCompareScaleFactor > lContainerHeight Then
                     m_sLastError = "Error trying to scale the compare image."
@@ -141,10 +138,10 @@ ErrorHandler:
                 End If
             End If
 
-            sTest = "5"
+            sStep = "5"
             dScaleFactor = lContainerHeight / oBitmap.Height
             If oBitmap.Width * dScaleFactor > lContainerWidth Then
-                sTest = "6"
+                sStep = "6"
                 dScaleFactor = lContainerWidth / oBitmap.Width
                 If oBitmap.Height * dScaleFactor > lContainerHeight Then
                     m_sLastError = "Error trying to scale the image."
@@ -153,7 +150,7 @@ ErrorHandler:
             End If
 
             '*** The image fingerprint
-            sTest = "7"
+            sStep = "7"
             ' Boxes take the scaled image size and are centred vertically. The compare image
             ' aligns left and the record image aligns right.
             Me.pbCompare.Height = oCompareBitmap.Height * dCompareScaleFactor
@@ -162,28 +159,28 @@ ErrorHandler:
             Me.pbCompare.Left = m_lImagesLeft
 
             '*** The record fingerprint
-            sTest = "8"
+            sStep = "8"
             Me.pbImage.Height = oBitmap.Height * dScaleFactor
             Me.pbImage.Width = oBitmap.Width * dScaleFactor
             Me.pbImage.Top = m_lImagesTop + (m_lImagesHeight - Me.pbImage.Height) / 2
             Me.pbImage.Left = (m_lImagesLeft + m_lImagesWidth) - Me.pbImage.Width
 
-            sTest = "9a"
+            sStep = "9a"
             ' Stretching into a box already sized to the scaled bitmap keeps the aspect ratio.
             Me.pbCompare.SizeMode = PictureBoxSizeMode.StretchImage
-            sTest = "9b"
+            sStep = "9b"
             Me.pbCompare.Image = oCompareBitmap
-            sTest = "9c"
+            sStep = "9c"
             Me.pbCompare.Visible = True
 
-            sTest = "10"
+            sStep = "10"
             Me.pbImage.SizeMode = PictureBoxSizeMode.StretchImage
-            sTest = "11"
+            sStep = "11"
             Me.pbImage.Image = oBitmap
-            sTest = "12"
+            sStep = "12"
             Me.pbImage.Visible = True
 
-            sTest = "13"
+            sStep = "13"
 
         End If
 
@@ -192,7 +189,7 @@ ErrorHandler:
         Exit Function
 
 ErrorHandler:
-        m_sLastError = "Error (DisplayImages - " & sTest & "): " & Err.Number & " - " & Err.Description
+        m_sLastError = "Error (DisplayImages - " & sStep & "): " & Err.Number & " - " & Err.Description
         If Not oCompareBitmap Is Nothing And Me.pbCompare.Image Is Nothing Then
             oCompareBitmap.Dispose()
         End If
